@@ -53,6 +53,8 @@ Public Class Form1
         Dim black As Color = Color.FromArgb(255, 0, 0, 0)
 
 
+        ' Each dropped bitmap starts a new region list.
+        regioncount = 0
         bmpName = sName & ".bmp"
         bmp = New Bitmap(bmpName)
 
