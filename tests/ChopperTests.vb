@@ -20,7 +20,8 @@ Public Class ChopperTests
     Public Sub DroppedBitmapIsCutIntoPowerOfTwoTilesListedInCsv()
         Dim sDir As String = TempFolder()
         MakeBitmap(Path.Combine(sDir, "map.bmp"), 1300, 600)
-        Directory.SetCurrentDirectory(sDir)
+        ' The bitmap lies outside the current directory.
+        Directory.SetCurrentDirectory(TempFolder())
         Using f As New ChopperForm()
             f.DropFile(Path.Combine(sDir, "map.bmp"))
         End Using

@@ -125,7 +125,7 @@ Public Class Form1
                 nb.save(sFile)
 
                 'write the chopped image's file name to the csv file
-                sLine = sFile
+                sLine = System.IO.Path.GetFileName(sFile)
                 csvFile.WriteLine(sLine)
                 nb = Nothing
                 g = Nothing
@@ -154,9 +154,8 @@ Public Class Form1
             If (System.IO.Path.GetExtension(files(0)) = ".bmp") Then
                 Dim sName As String
 
-                ' The directory is dropped, so Chop opens the .bmp and writes the .csv relative to
-                ' the current working directory.
-                sName = System.IO.Path.GetFileNameWithoutExtension(files(0))
+                ' Chop opens the .bmp and writes the .csv and the tiles in the bitmap's own folder.
+                sName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(files(0)), System.IO.Path.GetFileNameWithoutExtension(files(0)))
                 Chop(sName)
 
             Else
