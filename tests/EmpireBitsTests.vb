@@ -56,4 +56,18 @@ Public Class EmpireBitsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EveryColourGetsItsOwnRegion()
+        ' 100 colours, one a pixel.
+        Dim bm As New Bitmap(10, 10)
+        For n As Integer = 0 To 99
+            bm.SetPixel(n Mod 10, n \ 10, Color.FromArgb(n + 1, 0, 0))
+        Next
+        Using f As New EmpireBitsForm()
+            Dim r As BinaryReader = MakeBits(f, TempFolder(), bm)
+            Assert.Equal(CByte(99), r.ReadBytes(8 + 100)(8 + 99))
+            Assert.Equal(100, r.ReadInt32())
+        End Using
+    End Sub
+
 End Class

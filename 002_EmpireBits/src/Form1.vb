@@ -21,7 +21,8 @@ Public Class Form1
         Public y2 As Integer
         Public col As Color
     End Structure
-    Public regions(64) As EmpireRegion
+    ' One region for each pixel byte below the reserved 254 and 255.
+    Public regions(253) As EmpireRegion
     Public regioncount As Integer
 
     <STAThread()> Public Shared Sub Main()
