@@ -127,6 +127,8 @@ Public Class Form1
                 'write the chopped image's file name to the csv file
                 sLine = System.IO.Path.GetFileName(sFile)
                 csvFile.WriteLine(sLine)
+                g.Dispose()
+                nb.Dispose()
                 nb = Nothing
                 g = Nothing
 
@@ -139,6 +141,7 @@ Public Class Form1
             nY += nChopHeight
         End While
         csvFile.Close()
+        bm.Dispose()
 
     End Sub
 

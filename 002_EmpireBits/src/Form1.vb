@@ -155,6 +155,7 @@ Public Class Form1
             Next
         Next
         bw.Close()
+        bmp.Dispose()
     End Sub
 
     Private Sub Form1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop
