@@ -45,7 +45,6 @@ Public Class ChopperTests
         Dim sDir As String = TempFolder()
         ' Columns 32, 8, 2 and rows 16, 4, 1.
         MakeBitmap(Path.Combine(sDir, "pic.bmp"), 42, 21)
-        Directory.SetCurrentDirectory(sDir)
         Using f As New ChopperForm()
             f.DropFile(Path.Combine(sDir, "pic.bmp"))
         End Using
