@@ -44,7 +44,7 @@ Public Class Form1
         Dim x, y As Integer
         Dim b As Byte
         Dim c As Color
-        Dim nice As Integer
+        Dim regionindex As Integer
         Dim found As Boolean
         Dim rw, rh As Integer
         Dim bitarray(,) As Integer
@@ -95,30 +95,30 @@ Public Class Form1
                     bitarray(x, y) -= 1
                 Else
                     found = False
-                    nice = 0
+                    regionindex = 0
                     bitarray(x, y) += 1
-                    While (nice < regioncount)
-                        If (regions(nice).col.Equals(c)) Then
+                    While (regionindex < regioncount)
+                        If (regions(regionindex).col.Equals(c)) Then
                             found = True
-                            If (i < regions(nice).x) Then
-                                regions(nice).x = i
+                            If (i < regions(regionindex).x) Then
+                                regions(regionindex).x = i
 
                             End If
-                            If (i > regions(nice).x2) Then
-                                regions(nice).x2 = i
+                            If (i > regions(regionindex).x2) Then
+                                regions(regionindex).x2 = i
                             End If
-                            If (j < regions(nice).y) Then
-                                regions(nice).y = j
+                            If (j < regions(regionindex).y) Then
+                                regions(regionindex).y = j
                             End If
-                            If (j > regions(nice).y2) Then
-                                regions(nice).y2 = j
+                            If (j > regions(regionindex).y2) Then
+                                regions(regionindex).y2 = j
                             End If
                             ' Indices follow the order in which each color first appears.
-                            b = nice
+                            b = regionindex
                             bw.Write(b)
                             Exit While
                         End If
-                        nice += 1
+                        regionindex += 1
                     End While
                     If (Not found) Then
                         regions(regioncount).col = c
@@ -133,16 +133,16 @@ Public Class Form1
                 End If
             Next
         Next
-        nice = 0
+        regionindex = 0
         bw.Write(regioncount)
-        While (nice < regioncount)
-            bw.Write(regions(nice).x)
-            bw.Write(regions(nice).y)
+        While (regionindex < regioncount)
+            bw.Write(regions(regionindex).x)
+            bw.Write(regions(regionindex).y)
             ' Per region: x, y, width minus one, height minus one, then ARGB color.
-            bw.Write(regions(nice).x2 - regions(nice).x)
-            bw.Write(regions(nice).y2 - regions(nice).y)
-            bw.Write(regions(nice).col.ToArgb)
-            nice += 1
+            bw.Write(regions(regionindex).x2 - regions(regionindex).x)
+            bw.Write(regions(regionindex).y2 - regions(regionindex).y)
+            bw.Write(regions(regionindex).col.ToArgb)
+            regionindex += 1
         End While
         ' One Boolean byte per tile, row by row.
         For j = 0 To rh - 1
@@ -162,12 +162,12 @@ Public Class Form1
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
 
             Dim MyFiles As String() = e.Data.GetData(DataFormats.FileDrop)
-            Dim ss As String
+            Dim sName As String
 
             ' Only the first dropped file is used, and the extension must match exactly.
             If (System.IO.Path.GetExtension(MyFiles(0)) = ".bmp") Then
-                ss = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(MyFiles(0)), System.IO.Path.GetFileNameWithoutExtension(MyFiles(0)))
-                MakeTheBits(ss)
+                sName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(MyFiles(0)), System.IO.Path.GetFileNameWithoutExtension(MyFiles(0)))
+                MakeTheBits(sName)
             Else
                 MessageBox.Show("Must use bitmap.", "Error", MessageBoxButtons.OK)
             End If
