@@ -17,8 +17,8 @@ Public Class Form1
         Dim sFile As String
         Dim bm As Object
 
-        Dim sChopSize As Rectangle
-        Dim sDestSize As Rectangle
+        Dim rChopRect As Rectangle
+        Dim rDestRect As Rectangle
 
         sFile = sName & ".bmp"
 
@@ -31,8 +31,8 @@ Public Class Form1
         Dim nColumnsize As Collection = New Collection
         Dim nRowsize As Collection = New Collection
 
-        sChopSize = New Rectangle
-        sDestSize = New Rectangle
+        rChopRect = New Rectangle
+        rDestRect = New Rectangle
 
         Dim nChopWidth As Integer
 
@@ -101,19 +101,19 @@ Public Class Form1
                 g = System.Drawing.Graphics.FromImage(nb)
 
                 'the source position in the original image
-                sChopSize.X = nX
-                sChopSize.Y = nY
-                sChopSize.Width = nChopWidth
-                sChopSize.Height = nChopHeight
+                rChopRect.X = nX
+                rChopRect.Y = nY
+                rChopRect.Width = nChopWidth
+                rChopRect.Height = nChopHeight
 
                 'The position and size of the chopped buffer
-                sDestSize.X = 0
-                sDestSize.Y = 0
-                sDestSize.Width = nChopWidth
-                sDestSize.Height = nChopHeight
+                rDestRect.X = 0
+                rDestRect.Y = 0
+                rDestRect.Width = nChopWidth
+                rDestRect.Height = nChopHeight
 
                 'draw the image to the chopped buffer
-                g.DrawImage(bm, sDestSize, sChopSize, System.Drawing.GraphicsUnit.Pixel)
+                g.DrawImage(bm, rDestRect, rChopRect, System.Drawing.GraphicsUnit.Pixel)
 
                 'determine the part itteration number
                 nPartNo = (i - 1) * nColumnsize.Count + (nChopIdx - 1)
